@@ -57,7 +57,7 @@ Public Class Horario
         Get
             If DeviceNumber < 30 Then
                 ' Only circuits have value text. Every other kind gives an empty string.
-                Return Inst.Centrales(Central).Circuitos(DeviceNumber).ValText(Value)
+                Return Inst.Centrales(Central).Circuitos(DeviceNumber).ValueText(Value)
             Else
                 Return ""
             End If
@@ -88,7 +88,7 @@ Public Class Horario
     Public ReadOnly Property ImgEstado As String
         Get
             If DeviceNumber < 30 Then
-                Return Inst.Centrales(Central).Circuitos(DeviceNumber).Image(Value)
+                Return Inst.Centrales(Central).Circuitos(DeviceNumber).ImgEstado(Value)
             ElseIf DeviceNumber < 40 Then
                 Return Inst.Centrales(Central).Escenas(DeviceNumber - 30).Image
             ElseIf DeviceNumber < 50 Then
