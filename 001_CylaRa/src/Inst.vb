@@ -1582,7 +1582,7 @@ Public Module Inst
 
 #End Region
 
-    Private Class ClsEncriptar
+    Public Class ClsEncriptar
         Private Shared DesProvider As New System.Security.Cryptography.TripleDESCryptoServiceProvider
         Private Shared MD5 As New System.Security.Cryptography.MD5CryptoServiceProvider()
 
