@@ -1059,6 +1059,7 @@ Public Class Form1
                                 Num_Cond = -1
                                 Num_scene = -1
                                 Num_fun = -1
+                                Num_comands = -1
                                 Dim Sec As Boolean = CBool(Seguridad)
                                 Dim cen As New Central(Nombre, IpCentral, CInt(Puerto), Key, Sec, CInt(grupo))
                                 cen.Alarmas.Clear()
@@ -1245,7 +1246,7 @@ Public Class Form1
         cmd(4) = &H4E
         cmd(5) = &H44
         cmd(6) = &H4F
-        cmd(7) = Index
+        cmd(7) = Index + 1
 
         cmd = con.CompletarTrama(cmd)
         Dim UdsClient4 As ClsUdpSend = GetUdp(False)
