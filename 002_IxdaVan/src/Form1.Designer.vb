@@ -37,6 +37,7 @@ Partial Class Form1
         Me.MnuEnergia = New System.Windows.Forms.ToolStripMenuItem()
         Me.AboutToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.MnuMeteo = New System.Windows.Forms.ToolStripMenuItem()
+        Me.MnuCentrales = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnuAcercaDe = New System.Windows.Forms.ToolStripMenuItem()
         Me.TxtCom = New System.Windows.Forms.TextBox()
         Me.TabControl1 = New System.Windows.Forms.TabControl()
@@ -132,7 +133,7 @@ Partial Class Form1
         '
         'AboutToolStripMenuItem
         '
-        Me.AboutToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.MnuMeteo})
+        Me.AboutToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.MnuMeteo, Me.MnuCentrales})
         Me.AboutToolStripMenuItem.Name = "AboutToolStripMenuItem"
         Me.AboutToolStripMenuItem.Size = New System.Drawing.Size(95, 20)
         Me.AboutToolStripMenuItem.Text = "Configuracion"
@@ -142,6 +143,12 @@ Partial Class Form1
         Me.MnuMeteo.Name = "MnuMeteo"
         Me.MnuMeteo.Size = New System.Drawing.Size(187, 22)
         Me.MnuMeteo.Text = "Configuracion Meteo"
+        '
+        'MnuCentrales
+        '
+        Me.MnuCentrales.Name = "MnuCentrales"
+        Me.MnuCentrales.Size = New System.Drawing.Size(187, 22)
+        Me.MnuCentrales.Text = "Centrales"
         '
         'mnuAcercaDe
         '
@@ -266,5 +273,6 @@ Partial Class Form1
     Friend WithEvents PushToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents AboutToolStripMenuItem As ToolStripMenuItem
     Friend WithEvents MnuMeteo As ToolStripMenuItem
+    Friend WithEvents MnuCentrales As ToolStripMenuItem
     Friend WithEvents mnuAcercaDe As ToolStripMenuItem
 End Class

@@ -979,7 +979,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub MnuCentrales_Click(sender As Object, e As EventArgs)
+    Private Sub MnuCentrales_Click(sender As Object, e As EventArgs) Handles MnuCentrales.Click
         If Login Then
             Dim frm As New FrmCentrales()
             Dim dlgret As DialogResult = frm.ShowDialog()

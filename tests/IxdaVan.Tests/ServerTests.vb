@@ -32,7 +32,7 @@ Public Class ServerFixture
         WriteServiceAccount()
         Casa = New StandIn("Central.exe", "127.0.0.4 5000")
         Garaje = New StandIn("Central.exe", "127.0.0.5 5000 ABCDEFGH")
-        Frm = New Form1()
+        Frm = IxdaVan.My.MyProject.Forms.Form1 ' the program's main form is the default instance
         Frm.TimServer.Enabled = False
         Frm.cargarXml()
         Frm.AndroidDvLoad()
@@ -71,14 +71,15 @@ Public Class ServerFixture
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Subscriber.StopAsync().Wait()
-        Frm.Close()
+        If Not Frm.IsDisposed Then Frm.Close()
         Casa.Dispose()
         Garaje.Dispose()
         Licence.Dispose()
     End Sub
 End Class
 
-Public Class ServerTests
+<TestCaseOrderer("IxdaVan.Tests.ClosingLast", "IxdaVan.Tests")>
+Partial Public Class ServerTests
     Implements IClassFixture(Of ServerFixture)
 
     Private ReadOnly F As ServerFixture

@@ -53,17 +53,20 @@ Public Module Support
     End Function
 
     ''' <summary>
-    ''' Answers the modal dialogs a step opens: each tick hands every open form but the main one to
-    ''' the answer, which fills it in and closes it.
+    ''' Answers the dialogs a step opens: every form but the main one that shows is handed once to
+    ''' the answer (posted to its own message queue, so that a dialog it opens is answered too).
     ''' </summary>
     Public Function WithDialogs(answer As Action(Of Form), action As Action) As List(Of String)
         Dim seen As New List(Of String)
+        Dim answered As New HashSet(Of Form)
         Dim t As New Windows.Forms.Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
+                               answered.RemoveWhere(Function(f) f.IsDisposed OrElse Not f.Visible)
                                For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                   If TypeOf f Is Form1 OrElse Not f.Visible Then Continue For
+                                   If TypeOf f Is Form1 OrElse Not f.Visible OrElse answered.Contains(f) Then Continue For
+                                   answered.Add(f)
                                    seen.Add(f.GetType().Name & ":" & f.Text)
-                                   answer(f)
+                                   f.BeginInvoke(Sub() answer(f))
                                Next
                            End Sub
         t.Start()
