@@ -10,4 +10,6 @@ fi
 if ! locale -a | grep -qi '^es_ES.utf8$'; then
   sed -i 's/^# *es_ES.UTF-8 UTF-8/es_ES.UTF-8 UTF-8/' /etc/locale.gen && locale-gen >/dev/null
 fi
+# the preload library that lets Mono's SerialPort open the serial stand-in's pseudo-terminal
+mkdir -p stubs/Serial/bin && gcc -shared -fPIC -O2 -o stubs/Serial/bin/libptyserial.so stubs/Serial/ptyserial.c -ldl
 dotnet restore GaldaRo.slnx

@@ -227,11 +227,15 @@ Public Module InstAirZone
                 Dim clave As String = Comandos.Keys(0)
                 Dim Comando As Comando = Comandos(clave)
                 If Comando.Escritura Then
-                    Write(Comando.Device_Number, Comando.Funcion, Comando.Direccion, Comando.Valor)
+                    If IsNothing(Comando.Valores) Then Write(Comando.Device_Number, Comando.Funcion, Comando.Direccion, Comando.Valor) Else Write(Comando.Device_Number, Comando.Funcion, Comando.Direccion, Comando.Valores)
                     Comandos.Remove(clave)
                     Dim answer(0) As Byte
                     ' The entry only marks the command as processed; it does not show whether the
                     ' controller acknowledged the write.
+                    Respuestas.Add(clave, answer)
+                Else
+                    Dim answer As Byte() = Read(Comando.Device_Number, Comando.Funcion, Comando.Direccion, Comando.DataNumber)
+                    Comandos.Remove(clave)
                     Respuestas.Add(clave, answer)
                 End If
 
@@ -319,14 +323,14 @@ Public Module InstAirZone
                 Modbus_Data.Add(ModbusLength(1))
                 Modbus_Data.Add(ModbusLength(0))
             Next
-            sf = Hex(CRC(Modbus_Data.ToArray, 6)).Trim.PadLeft(4, "0")
+            sf = Hex(CRC(Modbus_Data.ToArray, Modbus_Data.Count)).Trim.PadLeft(4, "0")
 
             Modbus_Data.Add(CByte("&H" & sf(2) & sf(3)))
             Modbus_Data.Add(CByte("&H" & sf(0) & sf(1)))
 
             While OKRecepcion = False And Reintentos < 3
 
-                Puerto.Write(Modbus_Data.ToArray, 0, 8)
+                Puerto.Write(Modbus_Data.ToArray, 0, Modbus_Data.Count)
                 OKRecepcion = RecepcionDatos()
                 Reintentos += 1
             End While

@@ -44,12 +44,11 @@ Public Class Analizador
     ''' </summary>
     Public VOLT(2), AMP(2), PActiva(2), PReactiva(2), PF(2) As Single
 
-    Sub New()
+    Sub New(Optional Number As Integer = 1)
         'inicio archivo de configuracion
         Dim readF As System.IO.StreamReader
+        Me.Number = Number
         Try
-            ' Field initializers run before this body, so Number is still 1 here and the file read
-            ' is always Ana1.cfg.
             Dim strFilePath As String = "C:\Users\Public\Documents\log\Ana" + Number.ToString + ".cfg"
             If My.Computer.FileSystem.FileExists(strFilePath) = True Then
 

@@ -101,7 +101,7 @@ Module ComAnalizador
         Dim AnalizadorSlave As Byte = 1
         Analizadores.Clear()
         For c = 1 To SlaveNumber
-            Dim an As New Analizador
+            Dim an As New Analizador(c)
             an.Number = c
             Analizadores.Add(an)
             AddHandler an.Deslatre_Start, AddressOf Deslatre_Inicio

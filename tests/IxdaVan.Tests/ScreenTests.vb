@@ -60,13 +60,15 @@ Partial Public Class ServerTests
         WithDialogs(Sub(d) LogIn(d, "admin", "admin"), Sub() F.Frm.LogToolStripMenuItem.PerformClick())
     End Sub
 
+    ''' <summary>Settings are edited disconnected, so this runs after the meter tests (by name).</summary>
     <Fact>
     Public Sub ModbusScreenSavesThePortSettings()
         Dim original As String = File.ReadAllText(Log & "ConfigConModBus.cfg")
         WithDialogs(Sub(d)
                         If TypeOf d Is LoginForm1 Then LogIn(d, "admin", "admin") : Return
                         Dim m As FrmComAnalizador = CType(d, FrmComAnalizador)
-                        m.NumDevice.Value = 2
+                        If m.CmdEnaCom.Text = "DESCONECTAR" Then m.CmdEnaCom.PerformClick()
+                        m.NumDevice.Value = 3
                         m.DrpVelocidad.SelectedItem = "19200"
                         m.DrpParidad.SelectedItem = "Even"
                         m.DrpBitStop.SelectedItem = "2"
@@ -74,7 +76,8 @@ Partial Public Class ServerTests
                     End Sub, Sub() F.Frm.ModbusToolStripMenuItem.PerformClick())
         Dim lines As String() = File.ReadAllLines(Log & "ConfigConModBus.cfg")
         File.WriteAllText(Log & "ConfigConModBus.cfg", original)
-        Assert.Equal({"2", "19200", "Even", "8", "2"}, {lines(0), lines(2), lines(3), lines(4), lines(5)})
+        Assert.False(ComAnalizador.ComunicaionOK)
+        Assert.Equal({"3", "/dev/ttyUSB0", "19200", "Even", "8", "2"}, lines)
     End Sub
 
     <Fact>

@@ -3,14 +3,14 @@ Imports MQTTnet.Client
 Imports MQTTnet.ManagedClient
 
 ''' <summary>
-''' Form1 behind its licence check: the stand-ins (licence server, two centrals) started, then
-''' what Form1_Load runs after Licencia, and the UDP server that Timer1 opens.
+''' Form1 behind its licence check: the stand-ins (licence server, two centrals, the meters on the
+''' serial line) started, then what Form1_Load runs after Licencia, and the UDP server that Timer1 opens.
 ''' </summary>
 Public Class ServerFixture
     Implements IDisposable
 
     Public ReadOnly Licence As New StandIn("LicenseServer.exe", "http://127.0.0.1:8089/")
-    Public ReadOnly Casa, Garaje As StandIn
+    Public ReadOnly Casa, Garaje, Meters As StandIn
     Public ReadOnly Frm As Form1
     Public ReadOnly MqttPort As Integer = FreeTcpPort()
     Public ReadOnly Subscriber As IManagedMqttClient = New MqttFactory().CreateManagedMqttClient()
@@ -32,6 +32,11 @@ Public Class ServerFixture
         WriteServiceAccount()
         Casa = New StandIn("Central.exe", "127.0.0.4 5000")
         Garaje = New StandIn("Central.exe", "127.0.0.5 5000 ABCDEFGH")
+        ' an SDM120 as slave 1 (shedding Garaje over 1000 W) and a CIRCUTOR MINI as slave 2
+        WriteFile(Log & "ConfigConModBus.cfg", String.Join(vbCrLf, {"2", "/dev/ttyUSB0", "9600", "None", "8", "1"}))
+        WriteFile(Log & "Ana1.cfg", String.Join(vbCrLf, {"1000", "10", "01", "0"}))
+        WriteFile(Log & "Ana2.cfg", String.Join(vbCrLf, {"5000", "10", "00", "1"}))
+        Meters = New StandIn("Serial.exe", "/dev/ttyUSB0 1 2")
         Frm = IxdaVan.My.MyProject.Forms.Form1 ' the program's main form is the default instance
         Frm.TimServer.Enabled = False
         Frm.cargarXml()
@@ -74,6 +79,7 @@ Public Class ServerFixture
         If Not Frm.IsDisposed Then Frm.Close()
         Casa.Dispose()
         Garaje.Dispose()
+        Meters.Dispose()
         Licence.Dispose()
     End Sub
 End Class

@@ -22,13 +22,12 @@ Public Class StandIn
     End Function
 
     Public Sub Command(line As String)
+        Dim ignored As String = Nothing
+        While Lines.TryDequeue(ignored)
+        End While
         Proc.StandardInput.WriteLine(line)
         Proc.StandardInput.Flush()
-        Dim word As String = line.Split(" "c)(0)
-        WaitFor(Function() Lines.Contains("OK " & word))
-        Dim ignored As String = Nothing
-        While Lines.Contains("OK " & word) AndAlso Lines.TryDequeue(ignored)
-        End While
+        WaitFor(Function() Lines.Contains("OK " & line.Split(" "c)(0)))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
