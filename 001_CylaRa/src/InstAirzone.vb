@@ -141,9 +141,9 @@ Public Module InstAirZone
                         ' Each blocking read gives up after one second.
                         Puerto.ReadTimeout = 1000
                         Puerto.Open()
+                        ComunicaionOK = True
                         BucleComunicacion = New Thread(AddressOf BucleCom)
                         BucleComunicacion.Start()
-                        ComunicaionOK = True
 
                     Else
                         ComunicaionOK = False

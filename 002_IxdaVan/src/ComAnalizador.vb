@@ -54,10 +54,10 @@ Module ComAnalizador
                         End Select
                         Puerto.ReadTimeout = 1000
                         Puerto.Open()
-                        BucleComunicacion = New Thread(AddressOf BucleCom)
-                        BucleComunicacion.Start()
                         ' Read and Write refuse to send until this is True.
                         ComunicaionOK = True
+                        BucleComunicacion = New Thread(AddressOf BucleCom)
+                        BucleComunicacion.Start()
                     Else
                         ComunicaionOK = False
                     End If
