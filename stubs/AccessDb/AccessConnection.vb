@@ -19,11 +19,7 @@ Public Class AccessConnection
         table.Clear()
         Dim stored As DataTable = Load().Tables(table.TableName)
         For Each row As DataRow In stored.Rows
-            Dim copy As DataRow = table.NewRow()
-            For Each column As DataColumn In table.Columns
-                If stored.Columns.Contains(column.ColumnName) Then copy(column.ColumnName) = row(column.ColumnName)
-            Next
-            table.Rows.Add(copy)
+            table.Rows.Add(CopyOf(row, table))
         Next
         table.AcceptChanges()
         Return table.Rows.Count
@@ -38,14 +34,19 @@ Public Class AccessConnection
         stored.Rows.Clear()
         For Each row As DataRow In table.Rows
             If row.RowState = DataRowState.Deleted Then Continue For
-            Dim copy As DataRow = stored.NewRow()
-            For Each column As DataColumn In stored.Columns
-                If table.Columns.Contains(column.ColumnName) Then copy(column.ColumnName) = row(column.ColumnName)
-            Next
-            stored.Rows.Add(copy)
+            stored.Rows.Add(CopyOf(row, stored))
         Next
         db.WriteXml(DataSource, XmlWriteMode.WriteSchema)
         table.AcceptChanges()
         Return changes.Rows.Count
+    End Function
+
+    ''' <summary>A new row of the table holding the row's values in the columns both tables have.</summary>
+    Private Shared Function CopyOf(row As DataRow, into As DataTable) As DataRow
+        Dim copy As DataRow = into.NewRow()
+        For Each column As DataColumn In into.Columns
+            If row.Table.Columns.Contains(column.ColumnName) Then copy(column.ColumnName) = row(column.ColumnName)
+        Next
+        Return copy
     End Function
 End Class

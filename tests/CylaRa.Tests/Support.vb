@@ -25,14 +25,6 @@ Public Module Support
         Return m.Invoke(Nothing, args)
     End Function
 
-    Public Function FreeTcpPort() As Integer
-        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        l.Start()
-        Dim port As Integer = CType(l.LocalEndpoint, Net.IPEndPoint).Port
-        l.Stop()
-        Return port
-    End Function
-
     Public Function WaitFor(condition As Func(Of Boolean), Optional seconds As Integer = 10) As Boolean
         Dim limit As Date = Date.Now.AddSeconds(seconds)
         While Date.Now < limit
