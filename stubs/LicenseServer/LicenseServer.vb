@@ -48,7 +48,6 @@ Module Program
                 New XElement(Ns + (name & "Response"), New XElement(Ns + (name & "Result"), result)))))
         Dim body As Byte() = Encoding.UTF8.GetBytes(response.Declaration?.ToString() & response.ToString(SaveOptions.DisableFormatting))
         context.Response.ContentType = "text/xml; charset=utf-8"
-        context.Response.KeepAlive = False
         context.Response.ContentLength64 = body.Length
         context.Response.OutputStream.Write(body, 0, body.Length)
         context.Response.Close()

@@ -14,6 +14,10 @@ Public Module Support
     Private Function MakeFolder() As String
         Dim dir As String = Path.Combine(Path.GetTempPath(), "ixdavan-tests-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
+        ' Under Mono a synchronous call to the licence web service, made on a thread holding the
+        ' Windows Forms synchronization context, now and then waits out its one-minute timeout
+        ' (about one call in thirteen here), so the forms the tests make leave it uninstalled.
+        WindowsFormsSynchronizationContext.AutoInstall = False
         Directory.SetCurrentDirectory(dir)
         Environment.SetEnvironmentVariable("FCM_OUTBOX", Path.Combine(dir, "outbox"))
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Conf.accdb"), "C:\Users\Public\Documents\Conf.accdb")
