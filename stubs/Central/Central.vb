@@ -25,6 +25,10 @@ Module Program
     Dim SpecialDays As New Dictionary(Of Integer, Byte())  ' special day 1 or 2: (month, day) pairs
     Dim Triggers As Byte() = Enumerable.Repeat(CByte(&H42), 48).ToArray()
     Dim ClockOffset As TimeSpan = TimeSpan.Zero
+    ' the frames answered, none the start of another: a frame's name is the one it starts with, whatever bytes follow
+    ReadOnly Frames As String() = {"EESE", "VACT", "ALRM", "CONENABLE", "SETPOINT", "SVAL", "WCOW", "WCON", "SSCE", "WESC",
+        "RESC", "DOCOMAN", "COMANDO", "DESON", "DESOF", "METEO", "WHOR", "ENABLEHOR", "SETNOTI", "SETFH", "ESTADOINST",
+        "READDAY", "WRIDAYE", "CLEARESPCDAY", "CLEARHORARIO", "HORWRI", "READHOR", "HOREAD", "WTGR", "RETRIGGER", "USEPA"}
 
     Sub Main(args As String())
         If args.Length < 2 Then
@@ -119,7 +123,8 @@ Module Program
     End Function
 
     Function Answer(f As Byte()) As Byte()
-        Dim name As New String(Encoding.ASCII.GetString(f).TakeWhile(Function(c) Char.IsLetter(c) OrElse c = " "c).ToArray())
+        Dim ascii As String = Encoding.ASCII.GetString(f)
+        Dim name As String = If(Frames.FirstOrDefault(Function(n) ascii.StartsWith(n, StringComparison.Ordinal)), New String(ascii.TakeWhile(AddressOf Char.IsLetter).ToArray()))
         Dim args As Byte() = f.Skip(name.Length).ToArray()
         Console.WriteLine("RX " & name & " " & String.Join(",", args))
         Dim completed As Byte() = Text("COMPLETED")

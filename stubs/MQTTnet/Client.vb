@@ -226,13 +226,19 @@ Namespace MQTTnet.ManagedClient
         End Sub
 
         Private Sub ReadLoop(ch As MqttChannel)
+            Dim pinged As Date = Date.Now
             While Running
+                ' a ping each half keep-alive period, whether or not packets come in meanwhile
+                If (Date.Now - pinged).TotalMilliseconds >= KeepAlive * 500 Then
+                    ch.Write(MqttPacketType.PingReq, 0, New Byte() {})
+                    pinged = Date.Now
+                End If
                 Dim packet As MqttPacket
                 Try
                     packet = ch.Read()
                 Catch ex As IOException When TypeOf ex.InnerException Is SocketException AndAlso
-                        CType(ex.InnerException, SocketException).SocketErrorCode = SocketError.TimedOut
-                    ch.Write(MqttPacketType.PingReq, 0, New Byte() {})
+                        {SocketError.TimedOut, SocketError.WouldBlock}.Contains(CType(ex.InnerException, SocketException).SocketErrorCode)
+                    ' the read timed out (WouldBlock under Mono): the ping above goes out now
                     Continue While
                 End Try
                 If packet Is Nothing Then Return

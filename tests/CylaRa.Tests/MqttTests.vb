@@ -84,6 +84,14 @@ Public Class MqttTests
         Assert.Equal(250, Central.Consignas(0).Valor)
     End Sub
 
+    ''' <summary>Idle past its read timeout (half the keep-alive period), the client pings and keeps its connection.</summary>
+    <Fact>
+    Public Sub IdleClientKeepsItsConnection()
+        Dim subscriptions As Integer = F.Subscribed.Count
+        Thread.Sleep(22000) ' a dropped connection is made again, and subscribed again, 5 s after the drop
+        Assert.Equal(subscriptions, F.Subscribed.Count)
+    End Sub
+
     <Fact>
     Public Sub SetCircuitPublishesTheMappedValueToMosquittoSub()
         Dim psi As New Diagnostics.ProcessStartInfo("mosquitto_sub", "-h 127.0.0.1 -p " & F.Port & " -t casa/luz -C 1 -R -W 10") With {
