@@ -29,7 +29,7 @@ Public Class CtrCentral
         Dim index As Integer = Form1.Centrales.IndexOf(Device)
         If index >= 0 Then
             Form1.Centrales.RemoveAt(index)
-            Form1.IpDir.Remove(Device.Ip)
+            Form1.IpDir.RemoveAt(index)
         End If
         RaiseEvent delete()
     End Sub

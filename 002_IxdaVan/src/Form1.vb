@@ -88,12 +88,6 @@ Public Class Form1
             System.IO.File.Copy(location, "C:\Users\Public\Documents\log\ConfigConModBus.cfg", True)
         End If
 
-        For i As Integer = 0 To ComAnalizador.Analizadores.Count
-            Dim mnu As New ToolStripMenuItem("Analizador " + i.ToString)
-            AddHandler mnu.Click, AddressOf MnuAnalizador_Click
-            MnuEnergia.DropDownItems.Add(mnu)
-        Next
-
         If Not My.Computer.FileSystem.FileExists("C:\Users\Public\Documents\Conf.accdb") Then
             Try
                 My.Computer.FileSystem.CopyFile(InstallFolder & "\Conf.accdb", "C:\Users\Public\Documents\Conf.accdb")
@@ -107,10 +101,19 @@ Public Class Form1
         cargarXml()
         AndroidDvLoad()
         ComAnalizador.Inicio(Me)
+        MenuEnergia()
         ActualizarIp()
 
         MQTT.Iniciar(Me)
 
+    End Sub
+    ''' <summary>One Energia item per meter that ConfigConModBus.cfg names; the polling thread creates the meters.</summary>
+    Private Sub MenuEnergia()
+        For i As Integer = 0 To ComAnalizador.SlaveNumber - 1
+            Dim mnu As New ToolStripMenuItem("Analizador " + i.ToString)
+            AddHandler mnu.Click, AddressOf MnuAnalizador_Click
+            MnuEnergia.DropDownItems.Add(mnu)
+        Next
     End Sub
     Public Sub GuardarConfiguracion()
         Dim Handler As New StreamWriter("C:\Users\Public\Documents\log\AppData.cfg")
@@ -165,6 +168,8 @@ Public Class Form1
 
 
     Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        ' Application.Exit raises FormClosing again (under Mono, for this same form): stop once
+        RemoveHandler Me.FormClosing, AddressOf Form1_FormClosing
         StopServer()
         Application.Exit()
     End Sub
@@ -1001,7 +1006,35 @@ Public Class Form1
         Me.Loged = False
     End Sub
 
+    ''' <summary>
+    ''' Writes Centrales to Inst.xml: the element of a central still listed stays as it is, with its
+    ''' children; that of a removed one goes, and a new one gets its own Central element.
+    ''' </summary>
     Public Sub SalvarCentrales()
+        Const Archivo As String = "C:\inetpub\wwwroot\App_Data\Inst.xml"
+        Dim doc As New XmlDocument()
+        If File.Exists(Archivo) Then doc.Load(Archivo) Else doc.AppendChild(doc.CreateElement("Instalacion"))
+        Dim nuevas As New List(Of Central)(Centrales)
+        For Each nodo As XmlElement In doc.GetElementsByTagName("Central").Cast(Of XmlElement).ToList()
+            Dim cen As Central = nuevas.FirstOrDefault(Function(c) c.Name = nodo.GetAttribute("Nombre") And c.Ip = nodo.GetAttribute("IP") And c.Port.ToString = nodo.GetAttribute("Puerto"))
+            If Not IsNothing(cen) Then
+                nuevas.Remove(cen)
+            ElseIf {"Nombre", "IP", "Puerto", "Key", "Seguridad"}.All(AddressOf nodo.HasAttribute) Then
+                ' a central that cargarXml listed and that is gone from Centrales
+                nodo.ParentNode.RemoveChild(nodo)
+            End If
+        Next
+        For Each cen As Central In nuevas
+            Dim nodo As XmlElement = doc.CreateElement("Central")
+            nodo.SetAttribute("Nombre", cen.Name)
+            nodo.SetAttribute("IP", cen.Ip)
+            nodo.SetAttribute("Puerto", cen.Port.ToString)
+            nodo.SetAttribute("Key", If(cen.Pass, ""))
+            nodo.SetAttribute("Seguridad", cen.ConexionSegura.ToString)
+            nodo.SetAttribute("grupo", cen.Grupo.ToString)
+            doc.DocumentElement.AppendChild(nodo)
+        Next
+        doc.Save(Archivo)
     End Sub
 
     Private Sub PushToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PushToolStripMenuItem.Click

@@ -57,6 +57,7 @@ Public Class FrmCentrales
         If resp = Windows.Forms.DialogResult.OK Then
             ' The new panel is kept only when the edit dialog returns OK.
             Form1.Centrales.Add(dev)
+            Form1.IpDir.Add(dev.Ip)
             CargaPantalla()
         End If
     End Sub

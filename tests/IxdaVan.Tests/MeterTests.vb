@@ -52,11 +52,23 @@ Partial Public Class ServerTests
         Assert.Equal({"start", "end", "start"}, events)
     End Sub
 
-    ''' <summary>The Energia item "Analizador 0" (added by Form1_Load after the licence) opens meter 1.</summary>
+    ''' <summary>Energia, as Form1_Load fills it after the licence, holds one item per meter; the second opens the CIRCUTOR.</summary>
+    <Fact>
+    Public Sub EnergiaMenuListsEachMeter()
+        F.Meters.Command("LONG 2 30 2300 120 15 95 92 500")
+        Assert.Equal({"Analizador 0", "Analizador 1"}, F.Frm.MnuEnergia.DropDownItems.Cast(Of ToolStripItem)().Select(Function(i) i.Text))
+        F.Frm.MnuEnergia.DropDownItems(1).PerformClick()
+        Dim screen As FrmAnalizado = Application.OpenForms.OfType(Of FrmAnalizado)().Single()
+        Assert.Equal({"5000", "1"}, {screen.TxtPotencia.Text, CStr(screen.CmbModelo.SelectedIndex)})
+        Assert.True(WaitFor(Function() screen.LblPower.Text = "2300 W", 20))
+        screen.Close()
+    End Sub
+
+    ''' <summary>The Energia item "Analizador 0" opens meter 1.</summary>
     <Fact>
     Public Sub EnergiaScreenShowsTheMeterAndSavesItsSettings()
         F.Meters.Command("FLOAT 1 12 950")
-        CallPrivate(F.Frm, "MnuAnalizador_Click", New ToolStripMenuItem("Analizador 0"), EventArgs.Empty)
+        F.Frm.MnuEnergia.DropDownItems(0).PerformClick()
         Dim screen As FrmAnalizado = Application.OpenForms.OfType(Of FrmAnalizado)().Single()
         Assert.True(WaitFor(Function() screen.LblPower.Text = "950 W", 20))
         Assert.Equal("OK", screen.LblEst1.Text)

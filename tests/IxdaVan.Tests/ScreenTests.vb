@@ -1,12 +1,16 @@
 Imports Xunit.Abstractions
 Imports Xunit.Sdk
 
-''' <summary>Runs the test that closes the program's window after all the others of its class.</summary>
+''' <summary>
+''' Runs the tests that close a main window (and with it the servers the program's modules share)
+''' after all the others of its class: the fixture's window, then the start refused by the licence.
+''' </summary>
 Public Class ClosingLast
     Implements ITestCaseOrderer
 
     Public Function OrderTestCases(Of T As ITestCase)(testCases As IEnumerable(Of T)) As IEnumerable(Of T) Implements ITestCaseOrderer.OrderTestCases
-        Return testCases.OrderBy(Function(c) c.TestMethod.Method.Name = NameOf(ServerTests.ClosingTheWindowStopsTheServers)).ThenBy(Function(c) c.TestMethod.Method.Name)
+        Dim last As String() = {NameOf(ServerTests.ClosingTheWindowStopsTheServers), NameOf(ServerTests.LicenceIsAskedThreeTimesThenRefused)}
+        Return testCases.OrderBy(Function(c) Array.IndexOf(last, c.TestMethod.Method.Name)).ThenBy(Function(c) c.TestMethod.Method.Name)
     End Function
 End Class
 
@@ -178,16 +182,59 @@ Partial Public Class ServerTests
         Assert.Equal({"127.0.0.4", "127.0.0.5"}, F.Frm.IpDir)
     End Sub
 
+    ''' <summary>New and Borrar, then Aceptar: Inst.xml holds the new list, the kept central's element untouched.</summary>
+    <Fact>
+    Public Sub CentralsScreenSavesToInstXml()
+        Dim original As String = File.ReadAllText(AppData & "Inst.xml")
+        Using piscina As New StandIn("Central.exe", "127.0.0.6 5000")
+            Try
+                WithDialogs(Sub(d)
+                                If TypeOf d Is LoginForm1 Then
+                                    LogIn(d, "admin", "admin")
+                                ElseIf TypeOf d Is FrmCentral Then
+                                    CType(d, FrmCentral).TxtNombre.Text = "Piscina"
+                                    CType(d, FrmCentral).TxtIp.Text = "127.0.0.6"
+                                    CType(d, FrmCentral).OK_Button.PerformClick()
+                                ElseIf TypeOf d Is FrmCentrales Then
+                                    Dim list As FrmCentrales = CType(d, FrmCentrales)
+                                    list.CmdNew.PerformClick()
+                                    CType(list.Panel.Controls(1), CtrCentral).CmdDelete.PerformClick()
+                                    list.OK_Button.PerformClick()
+                                End If
+                            End Sub, Sub() F.Frm.MnuCentrales.PerformClick())
+                Dim saved As XElement() = XDocument.Load(AppData & "Inst.xml").Root.Elements("Central").ToArray()
+                Assert.Equal(2, saved.Length)
+                Assert.True(XNode.DeepEquals(XDocument.Parse(original).Root.Element("Central"), saved(0)))
+                Assert.Equal({"Piscina", "127.0.0.6", "5000", "", "False", "1"}, {"Nombre", "IP", "Puerto", "Key", "Seguridad", "grupo"}.Select(Function(a) saved(1).Attribute(a).Value))
+                piscina.Command("ALARMA 1")
+                Assert.True(piscina.Saw("RX AlmOk 1"))
+                F.Frm.cargarXml()
+                Assert.Equal({"Casa", "Piscina"}, F.Frm.Centrales.Select(Function(c) c.Name))
+            Finally
+                WriteFile(AppData & "Inst.xml", original)
+                F.Frm.cargarXml()
+            End Try
+        End Using
+    End Sub
+
     <Fact>
     Public Sub AboutBoxOpens()
         Dim seen As List(Of String) = WithDialogs(Sub(d) d.Close(), Sub() F.Frm.mnuAcercaDe.PerformClick())
         Assert.Contains("FrmAboutvb:Acerca de GaldaRo Server", seen)
     End Sub
 
-    ''' <summary>The start, as the program runs it: processor id, licence dialog and the refusal.</summary>
+    ''' <summary>
+    ''' The start, as the program runs it: processor id, licence dialog, the refusal, and the close
+    ''' that ends the message loop after one StopServer (its waits take 8 s).
+    ''' </summary>
     <Fact>
     Public Sub LicenceIsAskedThreeTimesThenRefused()
-        Dim frm As New Form1()
+        Dim frm As Form1 = Nothing
+        Dim start As New Thread(Sub()
+                                    frm = New Form1()
+                                    Application.Run(frm)
+                                End Sub) With {.IsBackground = True}
+        Dim refused As Date
         Dim seen As List(Of String) = WithDialogs(
             Sub(f)
                 If TypeOf f Is FrmLicencia Then
@@ -195,10 +242,15 @@ Partial Public Class ServerTests
                     CType(f, FrmLicencia).TxtPass.Text = "secreto"
                     CType(f, FrmLicencia).OK_Button.PerformClick()
                 Else
+                    refused = Date.Now
                     f.Close()
                 End If
             End Sub,
-            Sub() CallPrivate(frm, "Form1_Load", frm, EventArgs.Empty))
+            Sub()
+                start.Start()
+                WaitFor(Function() Not start.IsAlive, 60)
+            End Sub)
+        Assert.InRange((Date.Now - refused).TotalSeconds, 7, 15)
         Assert.Equal(3, seen.Where(Function(s) s.StartsWith("FrmLicencia")).Count())
         Assert.Contains(seen, Function(s) s.EndsWith(":Error"))
         Dim calls As String() = F.Licence.Lines.Where(Function(l) l.StartsWith("CALL UpdateUserIp mail=cliente@example.com")).ToArray()
@@ -211,7 +263,8 @@ Partial Public Class ServerTests
     <Fact>
     Public Sub ClosingTheWindowStopsTheServers()
         Dim windowHandle As IntPtr = F.Frm.Handle ' the window, as shown on screen, takes the close
-        F.Frm.Close()
+        F.Frm.BeginInvoke(Sub() F.Frm.Close())
+        Application.Run() ' ends with the Application.Exit of Form1_FormClosing
         Assert.False(MQTT.Conectado)
         Assert.True(WaitFor(Function() Not F.Subscriber.IsConnected))
         Using again As New Net.Sockets.UdpClient(21099)

@@ -42,6 +42,7 @@ Public Class ServerFixture
         Frm.cargarXml()
         Frm.AndroidDvLoad()
         ComAnalizador.Inicio(Frm)
+        CallPrivate(Frm, "MenuEnergia")
         CallPrivate(Frm, "ActualizarIp")
         MQTT.Iniciar(Frm)
         CallPrivate(Frm, "Timer1_Tick", Frm, EventArgs.Empty)
