@@ -217,6 +217,8 @@ Public Module Inst
 
             End While
             cargarXml()
+            ' After Finalizar(False) the MQTT client stays connected, so its central is added back here.
+            If MQTTConectado And Not IsNothing(MqttCentral) Then Centrales.Add(MqttCentral)
             While Not Conectado
                 Conectado = conectar()
             End While
@@ -403,7 +405,7 @@ Public Module Inst
             Select Case cen.Tipo
                 Case ClsCentral.Tipos.GaldaRo
                     Dim Trama() As Byte = {&H57, &H43, &H4F, &H57, Index + 1, 0, 0}
-                    Dim reduzco As Short = valor And &HFF00
+                    Dim reduzco As Integer = valor And &HFF00
                     reduzco >>= 8
                     Trama(5) = reduzco
 
@@ -1418,6 +1420,7 @@ Public Module Inst
                             End If
                         Case "Circuito"
                             Dim ele As New MQTTElement(MQTTElement.MQQTTElementType.Circuit)
+                            nomb = Nothing : tip = Nothing : TopicSend = Nothing
                             For i As Integer = 0 To reader.AttributeCount - 1
                                 reader.MoveToAttribute(i)
                                 Select Case reader.Name

@@ -155,9 +155,9 @@ Public Module InstAirZone
                 LectorArchivo.Close()
             Else
 
-                ' With no configuration file the flag is set True, but no port is opened and no
-                ' polling thread is started.
-                ComunicaionOK = True
+                ' With no configuration file no port is opened and no polling thread is started,
+                ' so communication stays off and a later Inicio tries again.
+                ComunicaionOK = False
             End If
 
         Catch ex As Exception
@@ -186,8 +186,10 @@ Public Module InstAirZone
                 If IsNothing(Puerto) = False Then
                     If Puerto.IsOpen Then Puerto.Close()
                 End If
-                Comandos.Clear()
-                Respuestas.Clear()
+                SyncLock Comandos
+                    Comandos.Clear()
+                    Respuestas.Clear()
+                End SyncLock
             Catch z As Exception
                 Intentos = Intentos + 1
                 ' Gives up after five failed attempts.
@@ -201,45 +203,49 @@ Public Module InstAirZone
     Private Sub BucleCom()
         Dim contador As Integer = 0
         While ComunicaionOK
-            ' Queued commands always take priority, and polling resumes only when the queue is
-            ' empty.
-            If Comandos.Count < 1 Then
-                ' Ciclo_Completo becomes True once every key in Registros has been polled at least
-                ' once.
-                If contador >= Registros.Count Then
-                    contador = 0
-                    Ciclo_Completo = True
-                End If
+            ' Callers touch Comandos, Respuestas and Registros only while this thread sleeps.
+            SyncLock Comandos
+                ' Queued commands always take priority, and polling resumes only when the queue is
+                ' empty.
+                If Comandos.Count < 1 Then
+                    ' Ciclo_Completo becomes True once every key in Registros has been polled at least
+                    ' once.
+                    If contador >= Registros.Count Then
+                        contador = 0
+                        Ciclo_Completo = True
+                    End If
 
-                Dim Dir As Integer = Registros.Keys(contador)
+                    Dim Dir As Integer = Registros.Keys(contador)
 
-                ' Every polled key is read from slave 1 with function 3, one register at a time.
-                Dim data As Byte() = Read(1, 3, Dir, 1)
+                    ' Every polled key is read from slave 1 with function 3, one register at a time.
+                    Dim data As Byte() = Read(1, 3, Dir, 1)
 
 
-                ' A one-register reply carries exactly two data bytes. Failed reads return a
-                ' 101-byte array, so this length check filters them out.
-                If data.Length = 2 Then Registros(Dir) = ConvertDatasToInt(data(0), data(1))
+                    ' A one-register reply carries exactly two data bytes. Failed reads return a
+                    ' 101-byte array, so this length check filters them out.
+                    If data.Length = 2 Then Registros(Dir) = ConvertDatasToInt(data(0), data(1))
 
-                contador += 1
-            Else
-
-                Dim clave As String = Comandos.Keys(0)
-                Dim Comando As Comando = Comandos(clave)
-                If Comando.Escritura Then
-                    If IsNothing(Comando.Valores) Then Write(Comando.Device_Number, Comando.Funcion, Comando.Direccion, Comando.Valor) Else Write(Comando.Device_Number, Comando.Funcion, Comando.Direccion, Comando.Valores)
-                    Comandos.Remove(clave)
-                    Dim answer(0) As Byte
-                    ' The entry only marks the command as processed; it does not show whether the
-                    ' controller acknowledged the write.
-                    Respuestas.Add(clave, answer)
+                    contador += 1
                 Else
-                    Dim answer As Byte() = Read(Comando.Device_Number, Comando.Funcion, Comando.Direccion, Comando.DataNumber)
-                    Comandos.Remove(clave)
-                    Respuestas.Add(clave, answer)
-                End If
 
-            End If
+                    Dim clave As String = Comandos.Keys(0)
+                    Dim Comando As Comando = Comandos(clave)
+                    If Comando.Escritura Then
+                        Dim Escrito As Boolean
+                        If IsNothing(Comando.Valores) Then Escrito = Write(Comando.Device_Number, Comando.Funcion, Comando.Direccion, Comando.Valor) Else Escrito = Write(Comando.Device_Number, Comando.Funcion, Comando.Direccion, Comando.Valores)
+                        Comandos.Remove(clave)
+                        Dim answer(0) As Byte
+                        ' The entry is posted only when the controller acknowledged the write; without it
+                        ' the waiting caller times out and returns False.
+                        If Escrito Then Respuestas.Add(clave, answer)
+                    Else
+                        Dim answer As Byte() = Read(Comando.Device_Number, Comando.Funcion, Comando.Direccion, Comando.DataNumber)
+                        Comandos.Remove(clave)
+                        Respuestas.Add(clave, answer)
+                    End If
+
+                End If
+            End SyncLock
             Thread.Sleep(150)
         End While
     End Sub
@@ -540,43 +546,50 @@ Public Module InstAirZone
     End Function
 
     ''' <summary>
-    ''' Queues a write and blocks the caller until BucleCom answers, or for at most about 8 s.
+    ''' Queues a write and blocks the caller until BucleCom answers, or until about 8 s of checks pass.
     ''' </summary>
     Public Function WriteModbus(NEsclavo As Byte, Funtion As Byte, addr As Integer, val As Integer()) As Boolean
         If ComunicaionOK = False Then Return False
 
         ' The id is built from seconds and milliseconds; at 7 s 45 ms it is "745". A "|" is
-        ' appended until no queued id matches.
+        ' appended until no queued id and no answer left by a caller that gave up matches.
         Dim num As String = DateTime.Now.Second.ToString & DateTime.Now.Millisecond.ToString
-        While Comandos.ContainsKey(num)
-            num &= "|"
-        End While
+        SyncLock Comandos
+            While Comandos.ContainsKey(num) Or Respuestas.ContainsKey(num)
+                num &= "|"
+            End While
 
-        Dim Comando = New Comando
-        Comando.Write(NEsclavo, Funtion, addr, val)
-        Comandos.Add(num, Comando)
+            Dim Comando = New Comando
+            Comando.Write(NEsclavo, Funtion, addr, val)
+            Comandos.Add(num, Comando)
+        End SyncLock
         Thread.Sleep(100)
         Dim Respuesta As Boolean = False
         Dim Continuar As Integer
 
-        ' 80 checks of 100 ms each, roughly 8 s, then returns False.
+        ' 80 checks of 100 ms each, roughly 8 s plus the wait for a command being served, then
+        ' returns False.
         While Respuesta = False And Continuar < 80
-            Respuesta = Respuestas.ContainsKey(num)
+            SyncLock Comandos
+                Respuesta = Respuestas.ContainsKey(num)
+            End SyncLock
 
             If Respuesta = False Then
                 Thread.Sleep(100)
                 Continuar += 1
             Else
 
-                ' Updates the cached value for any written address that is also polled, so readers
-                ' see it before the next poll.
-                For i As Integer = 0 To val.Count - 1
-                    If Registros.ContainsKey(addr + i) Then
-                        Registros(addr + i) = val(i)
-                    End If
-                Next
+                SyncLock Comandos
+                    ' Updates the cached value for any written address that is also polled, so
+                    ' readers see it before the next poll.
+                    For i As Integer = 0 To val.Count - 1
+                        If Registros.ContainsKey(addr + i) Then
+                            Registros(addr + i) = val(i)
+                        End If
+                    Next
 
-                Respuestas.Remove(num)
+                    Respuestas.Remove(num)
+                End SyncLock
 
             End If
         End While
@@ -590,28 +603,34 @@ Public Module InstAirZone
         If ComunicaionOK = False Then Return False
 
         Dim num As String = DateTime.Now.Second.ToString & DateTime.Now.Millisecond.ToString
-        While Comandos.ContainsKey(num)
-            num &= "|"
-        End While
+        SyncLock Comandos
+            While Comandos.ContainsKey(num) Or Respuestas.ContainsKey(num)
+                num &= "|"
+            End While
 
-        Dim Comando = New Comando
-        Comando.Write(NEsclavo, Funtion, addr, val)
-        Comandos.Add(num, Comando)
+            Dim Comando = New Comando
+            Comando.Write(NEsclavo, Funtion, addr, val)
+            Comandos.Add(num, Comando)
+        End SyncLock
         Thread.Sleep(100)
         Dim Respuesta As Boolean = False
         Dim Continuar As Integer
 
         While Respuesta = False And Continuar < 80
-            Respuesta = Respuestas.ContainsKey(num)
+            SyncLock Comandos
+                Respuesta = Respuestas.ContainsKey(num)
+            End SyncLock
 
             If Respuesta = False Then
                 Thread.Sleep(100)
                 Continuar += 1
             Else
-                If Registros.ContainsKey(addr) Then
-                    Registros(addr) = val
-                End If
-                Respuestas.Remove(num)
+                SyncLock Comandos
+                    If Registros.ContainsKey(addr) Then
+                        Registros(addr) = val
+                    End If
+                    Respuestas.Remove(num)
+                End SyncLock
 
             End If
         End While
@@ -627,19 +646,23 @@ Public Module InstAirZone
         If ComunicaionOK = False Then Return New Byte(NumeroDatos - 1) {}
 
         Dim num As String = DateTime.Now.Second.ToString & DateTime.Now.Millisecond.ToString
-        While Comandos.ContainsKey(num)
-            num &= "|"
-        End While
+        SyncLock Comandos
+            While Comandos.ContainsKey(num) Or Respuestas.ContainsKey(num)
+                num &= "|"
+            End While
 
-        Dim Comando = New Comando
-        Comando.Read(NEsclavo, Funtion, addr, NumeroDatos)
-        Comandos.Add(num, Comando)
+            Dim Comando = New Comando
+            Comando.Read(NEsclavo, Funtion, addr, NumeroDatos)
+            Comandos.Add(num, Comando)
+        End SyncLock
         Thread.Sleep(100)
         Dim Respuesta As Boolean = False
         Dim Continuar As Integer
 
         While Respuesta = False And Continuar < 80
-            Respuesta = Respuestas.ContainsKey(num)
+            SyncLock Comandos
+                Respuesta = Respuestas.ContainsKey(num)
+            End SyncLock
 
             If Respuesta = False Then
                 Thread.Sleep(100)
@@ -649,9 +672,11 @@ Public Module InstAirZone
         End While
 
         If Respuesta Then
-            Dim returnData As Byte() = DirectCast(Respuestas(num).Clone, Byte())
-            Respuestas.Remove(num)
-            Return returnData
+            SyncLock Comandos
+                Dim returnData As Byte() = DirectCast(Respuestas(num).Clone, Byte())
+                Respuestas.Remove(num)
+                Return returnData
+            End SyncLock
         End If
 
         Return New Byte(NumeroDatos - 1) {}

@@ -29,6 +29,7 @@ Public Class ClsUdpSend
     ''' </summary>
     Public Function Ini(puerto As Integer) As Integer
         Dim cIni As Boolean = False
+        Port = puerto
         While cIni = False
             cIni = conectar()
         End While

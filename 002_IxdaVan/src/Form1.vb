@@ -550,7 +550,7 @@ Public Class Form1
 
         If IsNumeric(Meteo.precipitacion) Then
 
-            Dim aux As Double = Replace(Meteo.precipitacion, ".", ",")
+            Dim aux As Double = Val(Replace(Meteo.precipitacion, ",", "."))
             aux *= 10
             If aux > 255 Then
                 aux = 255
@@ -954,7 +954,7 @@ Public Class Form1
 
             If TxtCom.Lines.Count > 20 Then
                 Dim Index As Integer = InStr(1, TxtCom.Text, vbCrLf)
-                TxtCom.Text = TxtCom.Text.Remove(0, Index) + final
+                TxtCom.Text = TxtCom.Text.Remove(0, Index + 1) + final
             Else
                 TxtCom.Text += final
 
@@ -1389,7 +1389,7 @@ Public Class Form1
         cmd(2) = &H4F
         cmd(3) = &H57
         cmd(4) = Index + 1
-        Dim aux As Short = valor And &HFF00
+        Dim aux As Integer = valor And &HFF00
         aux = aux >> 8
         cmd(5) = CByte(aux)
         If cmd(5) < 255 Then cmd(5) += 1

@@ -9,16 +9,17 @@ Public Class FrmAnalizado
                 ' plant in ChkList order, model index. Anything reading the file must keep this
                 ' order.
                 Dim ruta As String = "C:\Users\Public\Documents\log\Ana" + ana.Number.ToString + ".cfg"
+                ' IsNumeric accepts decimals, so CInt rounds, e.g. "2500.5" becomes 2500. A value
+                ' too large for Integer, or no model selected (SelectedIndex -1, which CByte
+                ' refuses), throws here and lands in Catch before the file is opened.
+                Dim Potencia As Integer = CInt(TxtPotencia.Text)
+                Dim Tipo As Analizador.TipoAnalizador = CType(CByte(CmbModelo.SelectedIndex), Analizador.TipoAnalizador)
                 sw = New StreamWriter(ruta)
                 sw.WriteLine(TxtPotencia.Text)
-                ' IsNumeric accepts decimals, so CInt rounds, e.g. "2500.5" becomes 2500. A value
-                ' too large for Integer throws and lands in Catch.
-                ana.PotMax = CInt(TxtPotencia.Text)
+                ana.PotMax = Potencia
 
                 sw.WriteLine(NumHisteresis.Value.ToString)
                 ana.Histeresis = Convert.ToInt32(NumHisteresis.Value)
-                ' If a later step throws, PotMax and Histeresis stay changed and Delastrados stays
-                ' partly rebuilt.
                 ana.Delastrados.Clear()
                 Dim trama As String = ""
                 For i As Integer = 0 To ChkList.Items.Count - 1
@@ -31,9 +32,7 @@ Public Class FrmAnalizado
                     End If
                 Next
                 sw.WriteLine(trama)
-                ' With no model selected, SelectedIndex is -1 and CByte throws, so the save error
-                ' is shown and the dialog returns Cancel.
-                ana.Tipo = CType(CByte(CmbModelo.SelectedIndex), Analizador.TipoAnalizador)
+                ana.Tipo = Tipo
                 sw.WriteLine(CInt(ana.Tipo))
                 sw.Close()
                 Me.DialogResult = System.Windows.Forms.DialogResult.OK

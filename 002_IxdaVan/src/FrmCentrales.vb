@@ -23,7 +23,10 @@ Public Class FrmCentrales
 
     Private Sub CargaPantalla()
 
+        ' The old rows are disposed once the click that may have come from one of them ends.
+        Dim filas As Control() = Panel.Controls.Cast(Of Control).ToArray
         Panel.Controls.Clear()
+        BeginInvoke(Sub() Array.ForEach(filas, Sub(f) f.Dispose()))
 
         Dim cont As Integer = 0
         For Each r As Central In Form1.Centrales

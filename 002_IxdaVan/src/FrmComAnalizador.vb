@@ -64,16 +64,18 @@ Public Class FrmComAnalizador
             For Each sp As String In SerialPort.GetPortNames()
                 DrpCom.Items.Add(sp)
             Next
-            Dim configuracion As New StreamReader(Ruta)
-            ' Reads must keep the SaveFile order. A missing file or a non-numeric first line
-            ' throws here.
-            NumDevice.Value = CInt(configuracion.ReadLine)
-            DrpCom.SelectedItem = configuracion.ReadLine
-            DrpVelocidad.SelectedItem = configuracion.ReadLine
-            DrpParidad.SelectedItem = configuracion.ReadLine
-            DrpNBit.SelectedItem = configuracion.ReadLine
-            DrpBitStop.SelectedItem = configuracion.ReadLine
-            configuracion.Close()
+            ' Without the file the settings start empty, and saving creates it.
+            If File.Exists(Ruta) Then
+                Dim configuracion As New StreamReader(Ruta)
+                ' Reads must keep the SaveFile order. A non-numeric first line throws here.
+                NumDevice.Value = CInt(configuracion.ReadLine)
+                DrpCom.SelectedItem = configuracion.ReadLine
+                DrpVelocidad.SelectedItem = configuracion.ReadLine
+                DrpParidad.SelectedItem = configuracion.ReadLine
+                DrpNBit.SelectedItem = configuracion.ReadLine
+                DrpBitStop.SelectedItem = configuracion.ReadLine
+                configuracion.Close()
+            End If
         End If
         AjustarEstado()
     End Sub

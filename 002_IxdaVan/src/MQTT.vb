@@ -124,7 +124,7 @@ Module MQTT
                             Case GaldaroMqtt.tipos.Consigna
                                 If IsNumeric(Value) Then
                                     Dim valor As Integer = CInt(Value)
-                                    If valor >= 0 And valor < 65000 Then Frm.SetConsigna(CShort(valor), CByte(e.Central), CByte(e.Index))
+                                    If valor >= 0 And valor < 65000 Then Frm.SetConsigna(BitConverter.ToInt16(BitConverter.GetBytes(valor), 0), CByte(e.Central), CByte(e.Index))
                                 End If
                             Case GaldaroMqtt.tipos.Escena
                                 Frm.SelectScene(CByte(e.Central), CByte(e.Index))

@@ -60,7 +60,7 @@ Module Meteo
                                         Dim Lluvia As String = reader.GetAttribute("value")
                                         If Not IsNothing(Lluvia) Then
                                             If IsNumeric(Lluvia) Then
-                                                PrecipitacionTotal += CDbl(Replace(Lluvia, ".", ","))
+                                                PrecipitacionTotal += Val(Replace(Lluvia, ",", "."))
                                             End If
                                         End If
                                     End If
@@ -87,7 +87,7 @@ Module Meteo
                                                     If Not IsNothing(Lluvia) Then
                                                         If IsNumeric(Lluvia) Then
                                                             precipitacion = Lluvia
-                                                            PrecipitacionTotal += CDbl(Replace(Lluvia, ".", ","))
+                                                            PrecipitacionTotal += Val(Replace(Lluvia, ",", "."))
                                                         End If
                                                     End If
                                                 Case "humidity"
@@ -145,7 +145,7 @@ Module Meteo
                                                 If Per = thora Then
                                                     precipitacion = Lluvia
                                                 End If
-                                                PrecipitacionTotal += CDbl(Replace(Lluvia, ".", ","))
+                                                PrecipitacionTotal += Val(Replace(Lluvia, ",", "."))
                                             End If
 
                                         End If

@@ -7,6 +7,9 @@ Imports System.Reflection
 Public Class AirZoneTests
     <Fact>
     Public Sub AirZoneStartsPollsWritesReadsAndStops()
+        File.Delete(Path.Combine(Folder, "C:\Users\Public\Documents\log\ConfigConAzone.cfg"))
+        InstAirZone.Inicio()
+        Assert.False(InstAirZone.ComunicaionOK)
         WriteFile("C:\Users\Public\Documents\log\ConfigConAzone.cfg", String.Join(vbCrLf, {"1", "/dev/ttyUSB1", "9600", "None", "8", "1"}))
         Using controller As New StandIn("Serial.exe", "/dev/ttyUSB1 1")
             controller.Command("REG 1 0 7")
@@ -19,7 +22,10 @@ Public Class AirZoneTests
             Assert.Equal(0, InstAirZone.Registros(259))
             Assert.True(InstAirZone.WriteModbus(1, 16, 256, {22, 5}))
             Assert.True(controller.Saw("RX 1 16 256 2 22 5"))
+            Assert.False(InstAirZone.WriteModbus(2, 6, 259, 3)) ' no slave 2 on the line
+            Assert.Equal(0, InstAirZone.Registros(259))
             Assert.Equal(New Byte() {0, 5}, InstAirZone.ReadModbus(1, 3, 257, 1))
+            Assert.Empty(InstAirZone.Respuestas) ' served after the write: nothing was posted for it
             InstAirZone.StopCom()
             Assert.False(InstAirZone.Puerto.IsOpen)
             Assert.Empty(InstAirZone.Comandos)

@@ -69,6 +69,12 @@ Partial Public Class ServerTests
     Public Sub EnergiaScreenShowsTheMeterAndSavesItsSettings()
         F.Meters.Command("FLOAT 1 12 950")
         F.Frm.MnuEnergia.DropDownItems(0).PerformClick()
+        Dim refused As FrmAnalizado = Application.OpenForms.OfType(Of FrmAnalizado)().Single()
+        refused.CmbModelo.SelectedIndex = -1 ' no model: the save is refused, the file kept whole
+        Dim seen As List(Of String) = WithDialogs(Sub(d) If TypeOf d IsNot FrmAnalizado Then d.Close(), Sub() refused.OK_Button.PerformClick())
+        Assert.Contains(seen, Function(s) s.EndsWith(":Error"))
+        Assert.Equal({"1000", "10", "01", "0"}, File.ReadAllLines(Log & "Ana1.cfg"))
+        F.Frm.MnuEnergia.DropDownItems(0).PerformClick()
         Dim screen As FrmAnalizado = Application.OpenForms.OfType(Of FrmAnalizado)().Single()
         Assert.True(WaitFor(Function() screen.LblPower.Text = "950 W", 20))
         Assert.Equal("OK", screen.LblEst1.Text)

@@ -68,20 +68,28 @@ Partial Public Class ServerTests
     <Fact>
     Public Sub ModbusScreenSavesThePortSettings()
         Dim original As String = File.ReadAllText(Log & "ConfigConModBus.cfg")
-        WithDialogs(Sub(d)
-                        If TypeOf d Is LoginForm1 Then LogIn(d, "admin", "admin") : Return
-                        Dim m As FrmComAnalizador = CType(d, FrmComAnalizador)
-                        If m.CmdEnaCom.Text = "DESCONECTAR" Then m.CmdEnaCom.PerformClick()
-                        m.NumDevice.Value = 3
-                        m.DrpVelocidad.SelectedItem = "19200"
-                        m.DrpParidad.SelectedItem = "Even"
-                        m.DrpBitStop.SelectedItem = "2"
-                        m.CmdGuardar.PerformClick()
-                    End Sub, Sub() F.Frm.ModbusToolStripMenuItem.PerformClick())
-        Dim lines As String() = File.ReadAllLines(Log & "ConfigConModBus.cfg")
+        File.Delete(Log & "ConfigConModBus.cfg") ' the first opening makes the file, the second reads it back
+        Dim saved As New List(Of String)
+        For Each first As Boolean In {True, False}
+            WithDialogs(Sub(d)
+                            If TypeOf d Is LoginForm1 Then LogIn(d, "admin", "admin") : Return
+                            Dim m As FrmComAnalizador = CType(d, FrmComAnalizador)
+                            If m.CmdEnaCom.Text = "DESCONECTAR" Then m.CmdEnaCom.PerformClick()
+                            If first Then
+                                m.NumDevice.Value = 3
+                                m.DrpCom.SelectedItem = "/dev/ttyUSB0"
+                                m.DrpVelocidad.SelectedItem = "19200"
+                                m.DrpParidad.SelectedItem = "Even"
+                                m.DrpNBit.SelectedItem = "8"
+                                m.DrpBitStop.SelectedItem = "2"
+                            End If
+                            m.CmdGuardar.PerformClick()
+                        End Sub, Sub() F.Frm.ModbusToolStripMenuItem.PerformClick())
+            saved.Add(String.Join(",", File.ReadAllLines(Log & "ConfigConModBus.cfg")))
+        Next
         File.WriteAllText(Log & "ConfigConModBus.cfg", original)
         Assert.False(ComAnalizador.ComunicaionOK)
-        Assert.Equal({"3", "/dev/ttyUSB0", "19200", "Even", "8", "2"}, lines)
+        Assert.Equal({"3,/dev/ttyUSB0,19200,Even,8,2", "3,/dev/ttyUSB0,19200,Even,8,2"}, saved)
     End Sub
 
     <Fact>

@@ -156,6 +156,8 @@ Partial Public Class ServerTests
         Assert.True(F.Casa.Saw("RX SVAL 1,2"))
         F.Publish("casa/caldera", "300")
         Assert.True(F.Casa.Saw("RX WCOW 1,2,45"))
+        F.Publish("casa/caldera", "40000") ' above Short's range: both bytes sent
+        Assert.True(F.Casa.Saw("RX WCOW 1,157,65"))
         F.Publish("casa/noche", "")
         Assert.True(F.Casa.Saw("RX SSCE 1"))
         F.Publish("casa/salir", "")
