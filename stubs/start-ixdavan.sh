@@ -5,7 +5,7 @@
 # Usage: stubs/start-ixdavan.sh [working folder]   (without a display, run it under xvfb-run -a)
 set -euo pipefail
 stubs="$(cd "$(dirname "$0")" && pwd)"
-bin="$stubs/../002_IxdaVan/src/bin/Debug/net48"
+bin="$stubs/../IxdaVan/src/bin/Debug/net48"
 work="${1:-$HOME/galdaro}"
 mkdir -p "$work" && cd "$work"
 [ -e 'C:\Users\Public\Documents\Conf.accdb' ] || cp "$bin/Conf.accdb" 'C:\Users\Public\Documents\Conf.accdb'
