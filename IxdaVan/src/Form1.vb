@@ -82,10 +82,7 @@ Public Class Form1
 
         Dim fi2 As New FileInfo("C:\Users\Public\Documents\log\ConfigConModBus.cfg")
         If Not fi2.Exists Then
-            Dim fullpath As String = System.Reflection.Assembly.GetExecutingAssembly().Location
-            Dim location As String = System.IO.Path.GetDirectoryName(fullpath)
-            location &= "\ConfigConModBus.cfg"
-            System.IO.File.Copy(location, "C:\Users\Public\Documents\log\ConfigConModBus.cfg", True)
+            System.IO.File.Copy(InstallFolder & "\ConfigConModBus.cfg", "C:\Users\Public\Documents\log\ConfigConModBus.cfg", True)
         End If
 
         If Not My.Computer.FileSystem.FileExists("C:\Users\Public\Documents\Conf.accdb") Then
@@ -276,10 +273,9 @@ Public Class Form1
 
                 If (receiveBytes.Length > 0) Then
                     Dim remoteIp As String = Me.RemoteIpEndPoint.Address.ToString()
-                    Dim val2 As New System.Collections.BitArray(receiveBytes)
-                    Dim sirecive As String = Encoding.UTF8.GetString(receiveBytes)
+                    Dim recibido As String = Encoding.UTF8.GetString(receiveBytes)
 
-                    If sirecive.StartsWith("ALARMA") AndAlso receiveBytes.Length > 6 Then
+                    If recibido.StartsWith("ALARMA") AndAlso receiveBytes.Length > 6 Then
                         If (Me.IpDir.Contains(remoteIp)) Then
 
                             Dim con As Central = Me.Centrales(Me.IpDir.IndexOf(remoteIp))
@@ -293,8 +289,8 @@ Public Class Form1
                             cmd(5) = receiveBytes(6) ' alarma ID
 
                             cmd = con.CompletarTrama(cmd)
-                            Dim UdsClient4 As ClsUdpSend = GetUdp(True)
-                            UdsClient4.SendTrama(con, cmd)
+                            Dim UdpEnvio As ClsUdpSend = GetUdp(True)
+                            UdpEnvio.SendTrama(con, cmd)
 
 
                             Dim Nombre As String = "Alarma no identificada"
@@ -310,7 +306,7 @@ Public Class Form1
 
                         End If
 
-                    ElseIf sirecive.StartsWith("TESCOM") Then
+                    ElseIf recibido.StartsWith("TESCOM") Then
 
                         If (Me.IpDir.Contains(remoteIp)) Then
 
@@ -324,11 +320,11 @@ Public Class Form1
                             cmd(4) = &H4B
 
                             cmd = con.CompletarTrama(cmd)
-                            Dim UdsClient4 As ClsUdpSend = GetUdp(True)
-                            UdsClient4.SendTrama(con, cmd)
+                            Dim UdpEnvio As ClsUdpSend = GetUdp(True)
+                            UdpEnvio.SendTrama(con, cmd)
                         End If
 
-                    ElseIf sirecive.EndsWith("PK") AndAlso receiveBytes.Length > 12 Then
+                    ElseIf recibido.EndsWith("PK") AndAlso receiveBytes.Length > 12 Then
 
                         If (Me.IpDir.Contains(remoteIp)) Then
 
@@ -343,8 +339,8 @@ Public Class Form1
                             cmd(5) = receiveBytes(11)
 
                             cmd = con.CompletarTrama(cmd)
-                            Dim UdsClient4 As ClsUdpSend = GetUdp(True)
-                            UdsClient4.SendTrama(con, cmd)
+                            Dim UdpEnvio As ClsUdpSend = GetUdp(True)
+                            UdpEnvio.SendTrama(con, cmd)
 
 
                             Txt_Add("Recibido paquete  " + con.Name)
@@ -370,11 +366,11 @@ Public Class Form1
                                         Next
 
                                         cmdUp = conUp.CompletarTrama(cmdUp)
-                                        Dim UdsClient5 As ClsUdpSend = GetUdp(False)
+                                        Dim UdpReenvio As ClsUdpSend = GetUdp(False)
 
-                                        AddHandler UdsClient5.UserPacketCompleted, AddressOf UserPacketCompleted
+                                        AddHandler UdpReenvio.UserPacketCompleted, AddressOf UserPacketCompleted
 
-                                        UdsClient5.SendTrama(conUp, cmdUp)
+                                        UdpReenvio.SendTrama(conUp, cmdUp)
                                     Else
 
                                     End If
@@ -586,8 +582,8 @@ Public Class Form1
 
 
             cmd = con.CompletarTrama(cmd)
-            Dim UdsClient4 As ClsUdpSend = GetUdp(False)
-            UdsClient4.SendTrama(con, cmd)
+            Dim UdpEnvio As ClsUdpSend = GetUdp(False)
+            UdpEnvio.SendTrama(con, cmd)
         Next
 
 
@@ -648,71 +644,71 @@ Public Class Form1
             Dim filename As String = Ruta + StrDate + ".xml"
             Dim fi As New System.IO.FileInfo(filename)
             If Not fi.Exists Then
-                Dim doc2 As New StreamWriter(filename, False, Encoding.Unicode)
+                Dim sw As New StreamWriter(filename, False, Encoding.Unicode)
                 Dim xml = "<?xml version='1.0' encoding='utf-16'?>" & vbCr & "<Historicos>" & vbCr & "</Historicos>"
-                doc2.Write(xml)
+                sw.Write(xml)
 
 
-                doc2.Close()
+                sw.Close()
             End If
             doc.Load(filename)
             Dim root As XmlNode = doc.DocumentElement
-            Dim user As XmlNode = doc.CreateElement("Historico")
+            Dim historico As XmlNode = doc.CreateElement("Historico")
             Dim attr As XmlAttribute = doc.CreateAttribute("Fecha")
             attr.Value = DateTime.Now.ToString()
-            user.Attributes.Append(attr)
-            root.AppendChild(user)
+            historico.Attributes.Append(attr)
+            root.AppendChild(historico)
 
             For i As Integer = 0 To ComAnalizador.Analizadores.Count - 1
                 Dim Analizador As Analizador = ComAnalizador.Analizadores(i)
-                Dim analisador2 As XmlNode = doc.CreateElement("Analizador")
+                Dim nodoAnalizador As XmlNode = doc.CreateElement("Analizador")
 
                 Dim attr2 As XmlAttribute = doc.CreateAttribute("Numero")
                 attr2.Value = i
-                analisador2.Attributes.Append(attr2)
+                nodoAnalizador.Attributes.Append(attr2)
 
                 Dim attr3 As XmlAttribute = doc.CreateAttribute("Tipo")
                 attr3.Value = CByte(ComAnalizador.Analizadores(i).Tipo)
-                analisador2.Attributes.Append(attr3)
+                nodoAnalizador.Attributes.Append(attr3)
 
                 Dim attr4 As XmlAttribute = doc.CreateAttribute("CURRENT")
                 attr4.Value = Analizador.CURRENT
-                analisador2.Attributes.Append(attr4)
+                nodoAnalizador.Attributes.Append(attr4)
 
                 Dim attr5 As XmlAttribute = doc.CreateAttribute("PFACTOR")
                 attr5.Value = Analizador.PFACTOR
-                analisador2.Attributes.Append(attr5)
+                nodoAnalizador.Attributes.Append(attr5)
 
                 Dim attr6 As XmlAttribute = doc.CreateAttribute("FREQUENCY")
                 attr6.Value = Analizador.FREQUENCY
-                analisador2.Attributes.Append(attr6)
+                nodoAnalizador.Attributes.Append(attr6)
 
                 Dim attr7 As XmlAttribute = doc.CreateAttribute("POWER")
                 attr7.Value = Analizador.POWER
-                analisador2.Attributes.Append(attr7)
+                nodoAnalizador.Attributes.Append(attr7)
 
                 Dim attr8 As XmlAttribute = doc.CreateAttribute("VOLTAGE")
                 attr8.Value = Analizador.VOLTAGE
-                analisador2.Attributes.Append(attr8)
+                nodoAnalizador.Attributes.Append(attr8)
 
                 Dim attr9 As XmlAttribute = doc.CreateAttribute("VOLTAMPS")
                 attr9.Value = Analizador.VOLTAMPS
-                analisador2.Attributes.Append(attr9)
+                nodoAnalizador.Attributes.Append(attr9)
 
 
                 If Analizador.Tipo = Analizador.TipoAnalizador.CIRCUITOR_MINI Then
 
                     Dim attr10inductiva As XmlAttribute = doc.CreateAttribute("INDUCTIVA")
                     attr10inductiva.Value = Analizador.INDUCTIVA
-                    analisador2.Attributes.Append(attr10inductiva)
+                    nodoAnalizador.Attributes.Append(attr10inductiva)
 
                     Dim attr11capacitiva As XmlAttribute = doc.CreateAttribute("CAPACITIVA")
                     attr11capacitiva.Value = Analizador.CAPACITIVA
-                    analisador2.Attributes.Append(attr11capacitiva)
+                    nodoAnalizador.Attributes.Append(attr11capacitiva)
 
                     Dim attr12coseno As XmlAttribute = doc.CreateAttribute("COSENO")
                     attr12coseno.Value = Analizador.COSENO
-                    analisador2.Attributes.Append(attr12coseno)
+                    nodoAnalizador.Attributes.Append(attr12coseno)
 
 
                     For indexFase = 0 To 2
@@ -727,29 +723,29 @@ Public Class Form1
                         End Select
                         Dim attr100 As XmlAttribute = doc.CreateAttribute("VOLT-" & faseNombre)
                         attr100.Value = Analizador.VOLT(indexFase)
-                        analisador2.Attributes.Append(attr100)
+                        nodoAnalizador.Attributes.Append(attr100)
 
                         Dim attr101 As XmlAttribute = doc.CreateAttribute("AMP-" & faseNombre)
                         attr101.Value = Analizador.AMP(indexFase)
-                        analisador2.Attributes.Append(attr101)
+                        nodoAnalizador.Attributes.Append(attr101)
 
                         Dim attr102 As XmlAttribute = doc.CreateAttribute("PActiva-" & faseNombre)
                         attr102.Value = Analizador.PActiva(indexFase)
-                        analisador2.Attributes.Append(attr102)
+                        nodoAnalizador.Attributes.Append(attr102)
 
                         Dim attr103 As XmlAttribute = doc.CreateAttribute("PReactiva-" & faseNombre)
                         attr103.Value = Analizador.PReactiva(indexFase)
-                        analisador2.Attributes.Append(attr103)
+                        nodoAnalizador.Attributes.Append(attr103)
 
                         Dim attr104 As XmlAttribute = doc.CreateAttribute("PF-" & faseNombre)
                         attr104.Value = Analizador.PF(indexFase)
-                        analisador2.Attributes.Append(attr104)
+                        nodoAnalizador.Attributes.Append(attr104)
 
                     Next
 
                 End If
 
-                user.AppendChild(analisador2)
+                historico.AppendChild(nodoAnalizador)
             Next
 
             doc.Save(filename)
@@ -774,11 +770,11 @@ Public Class Form1
                     cmd(3) = &H4F
                     cmd(4) = &H46
                     cmd = c.CompletarTrama(cmd)
-                    Dim UdsClient4 As ClsUdpSend = GetUdp(False)
-                    Dim result As Byte() = UdsClient4.SendRecvTrama(c, cmd)
-                    Dim sirecive As String = System.Text.Encoding.ASCII.GetString(result)
+                    Dim UdpEnvio As ClsUdpSend = GetUdp(False)
+                    Dim result As Byte() = UdpEnvio.SendRecvTrama(c, cmd)
+                    Dim recibido As String = System.Text.Encoding.ASCII.GetString(result)
 
-                    If (sirecive = "COMPLETED") Then
+                    If (recibido = "COMPLETED") Then
                         Txt_Add("Finalizado Delastre -" + c.Name)
                         Txt_AlmAdd("Finalizado Delastre -" + c.Name)
                     End If
@@ -802,11 +798,11 @@ Public Class Form1
                     cmd(3) = &H4F
                     cmd(4) = &H4E
                     cmd = c.CompletarTrama(cmd)
-                    Dim UdsClient4 As ClsUdpSend = GetUdp(False)
-                    Dim result As Byte() = UdsClient4.SendRecvTrama(c, cmd)
-                    Dim sirecive As String = System.Text.Encoding.ASCII.GetString(result)
+                    Dim UdpEnvio As ClsUdpSend = GetUdp(False)
+                    Dim result As Byte() = UdpEnvio.SendRecvTrama(c, cmd)
+                    Dim recibido As String = System.Text.Encoding.ASCII.GetString(result)
 
-                    If (sirecive = "COMPLETED") Then
+                    If (recibido = "COMPLETED") Then
                         Txt_Add("Iniciado Delastre -" + c.Name)
                         Txt_AlmAdd("Iniciado Delastre -" + c.Name)
                     End If
@@ -838,8 +834,8 @@ Public Class Form1
                 cmd(3) = &H45
 
                 cmd = c.CompletarTrama(cmd)
-                Dim UdsClient4 As ClsUdpSend = GetUdp(False)
-                Dim result As Byte() = UdsClient4.SendRecvTrama(c, cmd)
+                Dim UdpEnvio As ClsUdpSend = GetUdp(False)
+                Dim result As Byte() = UdpEnvio.SendRecvTrama(c, cmd)
 
                 Dim val As New List(Of Short)
 
@@ -854,51 +850,51 @@ Public Class Form1
                     dat2 = dat2 << 8
                     index += 1
                     Dim dato As Short = dat2 Or dat1
-                    val.Add(CShort(dato))
+                    val.Add(dato)
                 End While
                 Sensores.Add(c.Ip, val)
             Next
             If Not fi.Exists Then
-                Dim doc2 As New StreamWriter(filename, False, Encoding.Unicode)
+                Dim sw As New StreamWriter(filename, False, Encoding.Unicode)
                 Dim xml = "<?xml version='1.0' encoding='utf-16'?>" & vbCr & "<Historicos>" & vbCr & "</Historicos>"
-                doc2.Write(xml)
+                sw.Write(xml)
 
 
-                doc2.Close()
+                sw.Close()
             End If
             doc.Load(filename)
             Dim root As XmlNode = doc.DocumentElement
-            Dim user As XmlNode = doc.CreateElement("Historico")
+            Dim historico As XmlNode = doc.CreateElement("Historico")
             Dim attr As XmlAttribute = doc.CreateAttribute("Fecha")
             attr.Value = DateTime.Now.ToString()
-            user.Attributes.Append(attr)
-            root.AppendChild(user)
+            historico.Attributes.Append(attr)
+            root.AppendChild(historico)
 
             For Each k As KeyValuePair(Of String, List(Of Short)) In Sensores
-                Dim central2 As XmlNode = doc.CreateElement("Central")
+                Dim nodoCentral As XmlNode = doc.CreateElement("Central")
                 Dim attr2 As XmlAttribute = doc.CreateAttribute("IP")
                 attr2.Value = k.Key
-                central2.Attributes.Append(attr2)
+                nodoCentral.Attributes.Append(attr2)
 
                 For i As Integer = 0 To k.Value.Count - 1
-                    Dim circuito As XmlNode = doc.CreateElement("Sensor")
+                    Dim Sensor As XmlNode = doc.CreateElement("Sensor")
                     Dim attr4 As XmlAttribute = doc.CreateAttribute("Index")
                     Dim attr3 As XmlAttribute = doc.CreateAttribute("Value")
 
                     attr4.Value = i
                     attr3.Value = k.Value.Item(i).ToString()
-                    circuito.Attributes.Append(attr3)
-                    circuito.Attributes.Append(attr4)
-                    central2.AppendChild(circuito)
+                    Sensor.Attributes.Append(attr3)
+                    Sensor.Attributes.Append(attr4)
+                    nodoCentral.AppendChild(Sensor)
 
                 Next
-                user.AppendChild(central2)
+                historico.AppendChild(nodoCentral)
             Next
             If Not IsNothing(MQTT.SensorValue) Then
-                Dim central2 As XmlNode = doc.CreateElement("Central")
+                Dim nodoCentral As XmlNode = doc.CreateElement("Central")
                 Dim attr2 As XmlAttribute = doc.CreateAttribute("IP")
                 attr2.Value = "255.255.255.1"
-                central2.Attributes.Append(attr2)
+                nodoCentral.Attributes.Append(attr2)
 
                 For i As Integer = 0 To MQTT.SensorValue.Count - 1
                     Dim Sensor As XmlNode = doc.CreateElement("Sensor")
@@ -909,10 +905,10 @@ Public Class Form1
                     attr3.Value = MQTT.SensorValue.ElementAt(i).Value.ToString
                     Sensor.Attributes.Append(attr3)
                     Sensor.Attributes.Append(attr4)
-                    central2.AppendChild(Sensor)
+                    nodoCentral.AppendChild(Sensor)
 
                 Next
-                user.AppendChild(central2)
+                historico.AppendChild(nodoCentral)
             End If
             doc.Save(filename)
 
@@ -987,9 +983,7 @@ Public Class Form1
     Private Sub MnuCentrales_Click(sender As Object, e As EventArgs) Handles MnuCentrales.Click
         If Login Then
             Dim frm As New FrmCentrales()
-            Dim dlgret As DialogResult = frm.ShowDialog()
-            If dlgret = Windows.Forms.DialogResult.OK Then
-            End If
+            frm.ShowDialog()
         End If
 
     End Sub
@@ -1063,7 +1057,7 @@ Public Class Form1
 
         Dim fi As New System.IO.FileInfo("C:\inetpub\wwwroot\App_Data\Inst.xml")
         Dim Num_Central As Integer = -1
-        Dim Num_analiz As Integer = -1
+        Dim Num_circ As Integer = -1
         Dim Num_cons As Integer = -1
         Dim Num_Cond As Integer = -1
         Dim Num_scene As Integer = -1
@@ -1087,7 +1081,7 @@ Public Class Form1
                                 If IsNothing(grupo) Then grupo = "1"
 
                                 Num_Central += 1
-                                Num_analiz = -1
+                                Num_circ = -1
                                 Num_cons = -1
                                 Num_Cond = -1
                                 Num_scene = -1
@@ -1102,16 +1096,13 @@ Public Class Form1
 
                         Case "Circuito"
 
-                            Dim Analizador As String = reader.GetAttribute("Nombre")
-                            If Not IsNothing(Analizador) Then
-                                Num_analiz += 1
+                            Dim nombre As String = reader.GetAttribute("Nombre")
+                            If Not IsNothing(nombre) Then
+                                Num_circ += 1
                                 Dim topic As String = reader.GetAttribute("topic")
                                 If Not IsNothing(topic) Then
                                     If Not MQTT.PasarelaMqtt.ContainsKey(topic) Then
-                                        Dim p As GaldaroMqtt.tipos
-                                        p = GaldaroMqtt.tipos.Circuito
-                                        Dim pm As New GaldaroMqtt(p, Num_Central, Num_analiz, topic)
-                                        MQTT.PasarelaMqtt.Add(topic, pm)
+                                        MQTT.PasarelaMqtt.Add(topic, New GaldaroMqtt(GaldaroMqtt.tipos.Circuito, Num_Central, Num_circ, topic))
                                     End If
                                 End If
 
@@ -1128,10 +1119,7 @@ Public Class Form1
 
                                 If Not IsNothing(topic) Then
                                     If Not MQTT.PasarelaMqtt.ContainsKey(topic) Then
-                                        Dim p As GaldaroMqtt.tipos
-                                        p = GaldaroMqtt.tipos.Consigna
-                                        Dim pm As New GaldaroMqtt(p, Num_Central, Num_cons, topic)
-                                        MQTT.PasarelaMqtt.Add(topic, pm)
+                                        MQTT.PasarelaMqtt.Add(topic, New GaldaroMqtt(GaldaroMqtt.tipos.Consigna, Num_Central, Num_cons, topic))
                                     End If
                                 End If
                             End If
@@ -1158,10 +1146,7 @@ Public Class Form1
 
                                 If Not IsNothing(topic) Then
                                     If Not MQTT.PasarelaMqtt.ContainsKey(topic) Then
-                                        Dim p As GaldaroMqtt.tipos
-                                        p = GaldaroMqtt.tipos.Condicionado
-                                        Dim pm As New GaldaroMqtt(p, Num_Central, Num_Cond, topic)
-                                        MQTT.PasarelaMqtt.Add(topic, pm)
+                                        MQTT.PasarelaMqtt.Add(topic, New GaldaroMqtt(GaldaroMqtt.tipos.Condicionado, Num_Central, Num_Cond, topic))
                                     End If
                                 End If
                             End If
@@ -1175,10 +1160,7 @@ Public Class Form1
 
                                 If Not IsNothing(topic) Then
                                     If Not MQTT.PasarelaMqtt.ContainsKey(topic) Then
-                                        Dim p As GaldaroMqtt.tipos
-                                        p = GaldaroMqtt.tipos.Escena
-                                        Dim pm As New GaldaroMqtt(p, Num_Central, Num_scene, topic)
-                                        MQTT.PasarelaMqtt.Add(topic, pm)
+                                        MQTT.PasarelaMqtt.Add(topic, New GaldaroMqtt(GaldaroMqtt.tipos.Escena, Num_Central, Num_scene, topic))
                                     End If
                                 End If
                             End If
@@ -1191,10 +1173,7 @@ Public Class Form1
 
                                 If Not IsNothing(topic) Then
                                     If Not MQTT.PasarelaMqtt.ContainsKey(topic) Then
-                                        Dim p As GaldaroMqtt.tipos
-                                        p = GaldaroMqtt.tipos.FuncionEspecial
-                                        Dim pm As New GaldaroMqtt(p, Num_Central, Num_fun, topic)
-                                        MQTT.PasarelaMqtt.Add(topic, pm)
+                                        MQTT.PasarelaMqtt.Add(topic, New GaldaroMqtt(GaldaroMqtt.tipos.FuncionEspecial, Num_Central, Num_fun, topic))
                                     End If
                                 End If
                             End If
@@ -1208,10 +1187,7 @@ Public Class Form1
 
                                 If Not IsNothing(topic) Then
                                     If Not MQTT.PasarelaMqtt.ContainsKey(topic) Then
-                                        Dim p As GaldaroMqtt.tipos
-                                        p = GaldaroMqtt.tipos.Comando
-                                        Dim pm As New GaldaroMqtt(p, Num_Central, Num_comands, topic)
-                                        MQTT.PasarelaMqtt.Add(topic, pm)
+                                        MQTT.PasarelaMqtt.Add(topic, New GaldaroMqtt(GaldaroMqtt.tipos.Comando, Num_Central, Num_comands, topic))
                                     End If
                                 End If
                             End If
@@ -1282,13 +1258,13 @@ Public Class Form1
         cmd(7) = Index + 1
 
         cmd = con.CompletarTrama(cmd)
-        Dim UdsClient4 As ClsUdpSend = GetUdp(False)
+        Dim UdpEnvio As ClsUdpSend = GetUdp(False)
 
-        Dim result As Byte() = UdsClient4.SendRecvTrama(con, cmd)
+        Dim result As Byte() = UdpEnvio.SendRecvTrama(con, cmd)
 
-        Dim sirecive As String = System.Text.Encoding.ASCII.GetString(result)
+        Dim recibido As String = System.Text.Encoding.ASCII.GetString(result)
 
-        If (sirecive = "COMPLETED") Then
+        If (recibido = "COMPLETED") Then
 
             Txt_Add("Comando  Seleccionado, Central " & CentralNumber & " Indice " & Index)
         End If
@@ -1311,13 +1287,13 @@ Public Class Form1
         cmd(7) = Index + 1
 
         cmd = con.CompletarTrama(cmd)
-        Dim UdsClient4 As ClsUdpSend = GetUdp(False)
+        Dim UdpEnvio As ClsUdpSend = GetUdp(False)
 
-        Dim result As Byte() = UdsClient4.SendRecvTrama(con, cmd)
+        Dim result As Byte() = UdpEnvio.SendRecvTrama(con, cmd)
 
-        Dim sirecive As String = System.Text.Encoding.ASCII.GetString(result)
+        Dim recibido As String = System.Text.Encoding.ASCII.GetString(result)
 
-        If (sirecive = "COMPLETED") Then
+        If (recibido = "COMPLETED") Then
 
             Txt_Add("User Function Seleccionada, Central " & CentralNumber & " Indice " & Index)
         End If
@@ -1338,13 +1314,13 @@ Public Class Form1
         cmd(4) = Index + 1
 
         cmd = con.CompletarTrama(cmd)
-        Dim UdsClient4 As ClsUdpSend = GetUdp(False)
+        Dim UdpEnvio As ClsUdpSend = GetUdp(False)
 
-        Dim result As Byte() = UdsClient4.SendRecvTrama(con, cmd)
+        Dim result As Byte() = UdpEnvio.SendRecvTrama(con, cmd)
 
-        Dim sirecive As String = System.Text.Encoding.ASCII.GetString(result)
+        Dim recibido As String = System.Text.Encoding.ASCII.GetString(result)
 
-        If (sirecive.StartsWith("EVAL")) Then
+        If (recibido.StartsWith("EVAL")) Then
 
             Txt_Add("Escena Seleccionada, Central " & CentralNumber & " Indice " & Index)
         End If
@@ -1365,13 +1341,13 @@ Public Class Form1
         cmd(5) = val + 1
 
         cmd = con.CompletarTrama(cmd)
-        Dim UdsClient4 As ClsUdpSend = GetUdp(False)
+        Dim UdpEnvio As ClsUdpSend = GetUdp(False)
 
-        Dim result As Byte() = UdsClient4.SendRecvTrama(con, cmd)
+        Dim result As Byte() = UdpEnvio.SendRecvTrama(con, cmd)
 
-        Dim sirecive As String = System.Text.Encoding.ASCII.GetString(result)
+        Dim recibido As String = System.Text.Encoding.ASCII.GetString(result)
 
-        If (sirecive.StartsWith("EVAL")) Then
+        If (recibido.StartsWith("EVAL")) Then
 
             Txt_Add("Circuito  Modificado, Central " & CentralNumber & " Indice " & Index)
         End If
@@ -1397,13 +1373,13 @@ Public Class Form1
         If cmd(6) < 255 Then cmd(6) += 1
 
         cmd = con.CompletarTrama(cmd)
-        Dim UdsClient4 As ClsUdpSend = GetUdp(False)
+        Dim UdpEnvio As ClsUdpSend = GetUdp(False)
 
-        Dim result As Byte() = UdsClient4.SendRecvTrama(con, cmd)
+        Dim result As Byte() = UdpEnvio.SendRecvTrama(con, cmd)
 
-        Dim sirecive As String = System.Text.Encoding.ASCII.GetString(result)
+        Dim recibido As String = System.Text.Encoding.ASCII.GetString(result)
 
-        If (sirecive.StartsWith("SEPOI")) Then
+        If (recibido.StartsWith("SEPOI")) Then
 
             Txt_Add("Setpoint Modificado, Central " & CentralNumber & " Indice " & Index)
         End If
