@@ -56,25 +56,25 @@ Public Class Analizador
                 PotMax = readF.ReadLine
                 Histeresis = readF.ReadLine
 
-                Dim tt As String
-                tt = readF.ReadLine
-                If Not IsNothing(tt) Then
+                Dim linea As String
+                linea = readF.ReadLine
+                If Not IsNothing(linea) Then
 
                     ' Each character of the third line gives one load flag, where "1" means shed
                     ' and any other character means not shed.
-                    For x = 0 To tt.Length - 1
-                        If tt(x) = "1" Then
+                    For x = 0 To linea.Length - 1
+                        If linea(x) = "1" Then
                             Delastrados.Add(True)
                         Else
                             Delastrados.Add(False)
                         End If
                     Next
                 End If
-                tt = readF.ReadLine
-                If Not IsNothing(tt) Then
+                linea = readF.ReadLine
+                If Not IsNothing(linea) Then
                     ' The line is converted as a number into the enum, so text that is not numeric
                     ' throws and lands in the Catch.
-                    Tipo = tt
+                    Tipo = linea
                 End If
 
                 readF.Close()

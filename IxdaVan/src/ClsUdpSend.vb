@@ -88,16 +88,16 @@ Public Class ClsUdpSend
         ce = cen
         SendData = data
         ' Returns at once; a reply is reported only through UserPacketCompleted.
-        Dim ThreadID As New Thread(AddressOf SendingTrama)
-        ThreadID.Start()
+        Dim Hilo As New Thread(AddressOf SendingTrama)
+        Hilo.Start()
     End Sub
 
     Private Function Comunicacion(ByRef cen As Central, ByRef data() As Byte) As Boolean
         Try
             ' Connecting sets the default remote host, so Receive only accepts datagrams from cen.
             UdpClient.Connect(cen.Ip, cen.Port)
-            Dim isSend As Integer = UdpClient.Send(data, data.Length)
-            If (isSend > 0) Then
+            Dim bytesSent As Integer = UdpClient.Send(data, data.Length)
+            If (bytesSent > 0) Then
                 If SoloEnvio = True Then
                     UdpClient.Close()
                     Return True

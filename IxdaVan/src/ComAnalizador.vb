@@ -26,28 +26,28 @@ Module ComAnalizador
 
 
     Public Sub IniCOM()
-        Dim Dato As StreamReader = Nothing
+        Dim LectorArchivo As StreamReader = Nothing
         Try
             If File.Exists(Ruta) Then
-                Dato = New StreamReader(Ruta)
-                SlaveNumber = CInt(Dato.ReadLine())
+                LectorArchivo = New StreamReader(Ruta)
+                SlaveNumber = CInt(LectorArchivo.ReadLine())
                 ' With zero or fewer slaves the port is never opened.
                 If SlaveNumber > 0 Then
-                    Dim PuertoName As String = Dato.ReadLine()
+                    Dim PuertoName As String = LectorArchivo.ReadLine()
                     ' The named port must exist on this machine at start-up.
                     If (SerialPort.GetPortNames()).Contains(PuertoName) Then
                         Puerto.PortName = PuertoName
-                        Puerto.BaudRate = CInt(Dato.ReadLine())
+                        Puerto.BaudRate = CInt(LectorArchivo.ReadLine())
                         ' Unrecognised parity or stop-bits text leaves the port's current setting.
-                        Select Case Dato.ReadLine()
+                        Select Case LectorArchivo.ReadLine()
                             Case "Even" : Puerto.Parity = Parity.Even
                             Case "Mark" : Puerto.Parity = Parity.Mark
                             Case "None" : Puerto.Parity = Parity.None
                             Case "Odd" : Puerto.Parity = Parity.Odd
                             Case "Space" : Puerto.Parity = Parity.Space
                         End Select
-                        Puerto.DataBits = CInt(Dato.ReadLine())
-                        Select Case Dato.ReadLine()
+                        Puerto.DataBits = CInt(LectorArchivo.ReadLine())
+                        Select Case LectorArchivo.ReadLine()
                             Case "Ninguno" : Puerto.StopBits = StopBits.None
                             Case "1" : Puerto.StopBits = StopBits.One
                             Case "2" : Puerto.StopBits = StopBits.Two
@@ -64,14 +64,14 @@ Module ComAnalizador
                 Else
                     ComunicaionOK = False
                 End If
-                Dato.Close()
+                LectorArchivo.Close()
             End If
         Catch ex As Exception
             ' Any failure, including a non-numeric line in the file, closes the port and leaves
             ' polling disabled.
             ComunicaionOK = False
             Puerto.Close()
-            If Not IsNothing(Dato) Then Dato.Close()
+            If Not IsNothing(LectorArchivo) Then LectorArchivo.Close()
             ComunicaionOK = False
         End Try
     End Sub
@@ -303,7 +303,6 @@ Module ComAnalizador
             End If
             Dim datBytes(1) As Byte
             Dim datos(7) As Byte
-            Dim valores(NumeroDatos - 1) As Integer
             datos(0) = NEsclavo
             datos(1) = Funcion
             datBytes = ExtraerByte(DireccionIni)
@@ -340,12 +339,12 @@ Module ComAnalizador
     ''' here: 00 00 01 F4 gives 500.
     ''' </summary>
     Private Function ConvertDatasToInt(b1 As Byte, b2 As Byte, b3 As Byte, b4 As Byte) As Integer
-        Dim datafloat(3) As Byte
-        datafloat(0) = b4
-        datafloat(1) = b3
-        datafloat(2) = b2
-        datafloat(3) = b1
-        Return BitConverter.ToInt32(datafloat, 0)
+        Dim data(3) As Byte
+        data(0) = b4
+        data(1) = b3
+        data(2) = b2
+        data(3) = b1
+        Return BitConverter.ToInt32(data, 0)
     End Function
 
     Private Function ConvertDatasToInt(b1 As Byte, b2 As Byte) As Integer
@@ -371,14 +370,13 @@ Module ComAnalizador
             Dim hx As String = Hex(data(0)).PadLeft(2, "0") & Hex(data(1)).PadLeft(2, "0") & Hex(data(2)).PadLeft(2, "0") & Hex(data(3)).PadLeft(2, "0")
             Dim in1 As Integer = 0
             Dim in2 As Integer = 0
-            Dim bytedate(3) As Byte
+            Dim res_bytes(3) As Byte
             For in1 = 0 To hx.Length - 1 Step 2
-                bytedate(in2) = Byte.Parse(hx(in1) & hx(in1 + 1), Globalization.NumberStyles.HexNumber)
+                res_bytes(in2) = Byte.Parse(hx(in1) & hx(in1 + 1), Globalization.NumberStyles.HexNumber)
                 in2 += 1
             Next
-            Array.Reverse(bytedate)
-            Dim re As Single = BitConverter.ToSingle(bytedate, 0)
-            Return re
+            Array.Reverse(res_bytes)
+            Return BitConverter.ToSingle(res_bytes, 0)
         Catch ex As Exception
             Return 0
         End Try
@@ -412,7 +410,7 @@ Module ComAnalizador
             crc_r = crc_d Xor MB_aray(crc)
             For IsFlag = 0 To 7
                 If (crc_r And &H1) = &H1 Then
-                    crc_r = (CUInt((crc_r >> &H1)) Xor &HA001)
+                    crc_r = (crc_r >> &H1) Xor &HA001
                 Else
                     crc_r = (crc_r >> &H1)
                 End If

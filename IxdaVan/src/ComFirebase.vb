@@ -70,10 +70,9 @@ Module ComFirebase
             mss.Android.Notification.Title = al
             ' The sound sent is the enum member's name.
             mss.Android.Notification.Sound = sound.ToString
-            Dim txtR As String
             Try
                 ' An error on one token is swallowed, so the other devices still get the alarm.
-                txtR = Await FirebaseMessaging.DefaultInstance.SendAsync(mss)
+                Await FirebaseMessaging.DefaultInstance.SendAsync(mss)
             Catch ex As Exception
 
             End Try

@@ -58,7 +58,6 @@ Public Class FrmComAnalizador
         End If
     End Sub
     Private Sub FrmComAnalizador_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim Archivo As String = Reflection.Assembly.GetExecutingAssembly().Location
         ' Ports and saved settings load only on the first opening, while the list is still empty.
         If DrpCom.Items.Count = 0 Then
             For Each sp As String In SerialPort.GetPortNames()

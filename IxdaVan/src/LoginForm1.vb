@@ -2,17 +2,17 @@ Public Class LoginForm1
 
     Private Sub OK_Click(sender As System.Object, e As System.EventArgs) Handles OK.Click
         Dim CDS As New ConfDataSet
-        Dim ConfDataSetTableAdapters As New ConfDataSetTableAdapters.UsersTableAdapter
-        ConfDataSetTableAdapters.Fill(CDS.Users)
-        Dim ContactFound As Boolean = False
+        Dim UsersTableAdapter As New ConfDataSetTableAdapters.UsersTableAdapter
+        UsersTableAdapter.Fill(CDS.Users)
+        Dim UserFound As Boolean = False
         For Each row As ConfDataSet.UsersRow In CDS.Users.Rows
             If (UsernameTextBox.Text = row.Nombre And PasswordTextBox.Text = row.Contraseña) Then
-                ContactFound = True
+                UserFound = True
                 Exit For
             End If
         Next
 
-        If (ContactFound) Then
+        If (UserFound) Then
             Me.DialogResult = DialogResult.OK
         Else
             Me.DialogResult = DialogResult.Cancel
