@@ -23,7 +23,7 @@ Public Module Inst
     Private SensoresDisponibles As List(Of ClsSensor.Tipos)
     Private Conectado As Boolean = False
     Private MQTTConectado As Boolean = False
-    Private TimPacket As Byte = 30
+    Private TimPacket As Byte = TimLostPacket
     Private Const PackWait As Byte = 3
     Private ComandoSend As Byte = 0
     Private CentralCom As Byte = 0
@@ -921,9 +921,9 @@ Public Module Inst
             Trama(5) = &H49
             Trama(6) = VecIndex
             Trama(7) = Dia
-            Dim incicator As Integer = (VecIndex - 1) * 20
+            Dim inicio As Integer = (VecIndex - 1) * 20
             Dim pos As Integer = 8
-            For i As Integer = incicator To incicator + 19
+            For i As Integer = inicio To inicio + 19
                 If i < TimeTable.Count Then
                     Dim elemento = TimeTable(i)
                     Trama(pos) = elemento.Hora

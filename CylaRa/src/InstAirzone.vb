@@ -458,10 +458,8 @@ Public Module InstAirZone
     ''' </summary>
     Private Function ConvertDatasToInt(b1 As Byte, b2 As Byte, b3 As Byte, b4 As Byte) As Integer
 
-        Dim dvol As Integer = BitConverter.ToInt32(New Byte() {b4, b3, _
+        Return BitConverter.ToInt32(New Byte() {b4, b3, _
                                   b2, b1}, 0)
-
-        Return dvol
     End Function
 
     ''' <summary>
